@@ -20,7 +20,7 @@ Namespace Global.com.epson.pos.driver
 
         ' The settings as item and 4-byte value, in the order they were first set.
         Private ReadOnly m_Settings As New Dictionary(Of Integer, Integer) From {
-            {ITEM_PAPER_SOURCE, 15}, {ITEM_PRINTING_BPP, 0}}
+            {ITEM_PAPER_SOURCE, m_BinValues(0)}, {ITEM_PRINTING_BPP, 0}}
 
         ' Buffers handed out by GetRange, freed by Close.
         Private ReadOnly m_Buffers As New List(Of IntPtr)
