@@ -87,7 +87,7 @@ Public Class Form1
                     System.Runtime.InteropServices.Marshal.Copy(DevModePtr_W, _
                                                                 dmData, _
                                                                 0, _
-                                                                DataSize_W - 1)
+                                                                DataSize_W)
 
                     'すべての選択可能な Paper Binをスキャンする
 
