@@ -214,6 +214,8 @@ Public Class Form1
     ''' feed-and-cut bin. The resulting DEVMODE is handed to e.PrinterSettings.
     ''' </summary>
     Private Sub SetPrintMode(ByVal e As PrintDocument)
+        '戻り値初期化
+        retVal = -1
         Try
             Dim tmpdata1 As UInteger
             Dim tmpdata2 As UInteger
