@@ -23,6 +23,9 @@ Public Class Form1
     Private Const ESD_DC_1_BPP As Integer = &H0
     Private Const ESD_DC_4_BPP As Integer = &H1
 
+    ' Frees the DEVMODE handle that GetHdevmode allocates.
+    Private Declare Function GlobalFree Lib "kernel32" (ByVal hMem As IntPtr) As IntPtr
+
     '構造体定義
     Dim m_objAPI As APDDM = New APDDM
 
@@ -166,6 +169,7 @@ Public Class Form1
                 MessageBox.Show("Devmode API　実行中にエラーが発生しました。", "Program15", _
                     MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End If
+            GlobalFree(hdevmode)
 
         Catch ex As Exception
 
@@ -287,6 +291,7 @@ Public Class Form1
 
             h_devMode1.Free()
             h_devMode2.Free()
+            GlobalFree(hdevmode)
         Catch ex As Exception
             retVal = -1
         Finally
