@@ -362,6 +362,7 @@ Public Class Form1
             e.Graphics.DrawString("______________________________________", hFont, Brushes.Black, x, y)
 
             '合計行のフォント設定
+            hFont.Dispose()
             hFont = New System.Drawing.Font("ＭＳ ゴシック", 20, FontStyle.Regular, GraphicsUnit.Point)
             ' Subtracting 4 pulls the large total line closer to the lines around it.
             lineHeight = hFont.GetHeight(e.Graphics) - 4
@@ -369,6 +370,7 @@ Public Class Form1
             y += lineHeight * 1.2
             e.Graphics.DrawString("合計       ￥21,000", hFont, Brushes.Black, x - 1.5, y)
 
+            hFont.Dispose()
             hFont = New System.Drawing.Font("ＭＳ ゴシック", 10, FontStyle.Regular, GraphicsUnit.Point)
             lineHeight = hFont.GetHeight(e.Graphics)
 
@@ -383,11 +385,15 @@ Public Class Form1
 
             m_Page += 1
         Else
+            hFont.Dispose()
+            bFont.Dispose()
             ' Returning here ends the page without drawing anything.
             MessageBox.Show("プリンタを利用できません。", "Program15", _
                 MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Return
         End If
+        hFont.Dispose()
+        bFont.Dispose()
     End Sub
 
     Private Sub cmdClose_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdClose.Click
