@@ -40,7 +40,6 @@ Public Class Form1
     '戻り値宣言
     Dim retVal As Integer
 
-    '' //▼Step3
     Private dmData() As Short
 
     ''' <summary>
@@ -49,14 +48,13 @@ Public Class Form1
     ''' </summary>
     Private selected1 As Integer
     Private selected2 As Integer
-    ''//▲Step3
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
-        'Step3 JIS3002日本レシート券2 Paper Bin設定
+        'JIS3002日本レシート券2 Paper Bin設定
         Try
             '////////////////////////////
-            '// Step3 用紙ソースセット //
+            '//    用紙ソースセット     //
             '////////////////////////////
             pdPrint = New PrintDocument()
             pdPrint.PrinterSettings.PrinterName = PRINTER_NAME
@@ -66,11 +64,9 @@ Public Class Form1
             ' that configuration.
             hdevmode = pdPrint.PrinterSettings.GetHdevmode()
 
-            ' ====[１]====
             '' 論理名にて印刷可能に設定
             If (m_objAPI.OpenW(PRINTER_NAME, 1, hdevmode) = 0) Then
 
-                ' ====[２]====
                 ' 情報を取得
                 Dim DevModePtr_W As IntPtr
                 Dim HeaderSize_W As UInteger
@@ -160,7 +156,6 @@ Public Class Form1
                 End If
             End If
 
-            ' ====[６]====
             '' 使用したポートを閉じる
             If (m_objAPI.Close() <> 0) Then
 
@@ -174,11 +169,9 @@ Public Class Form1
         Catch ex As Exception
 
         End Try
-        'Step3 JIS3002日本レシート券2 Paper Bin設定
 
     End Sub
 
-    '' //Step3
     Private Sub cmdPrint_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdPrint.Click
 
         '戻り値初期化
@@ -305,7 +298,7 @@ Public Class Form1
     '' このハンドラに関する詳細な情報は、Microsoft Visual Studio .NET Help の 'PrintPageEventArgs クラス' に含まれています。
     Private Sub pdPrint_Print(ByVal sender As Object, ByVal e As PrintPageEventArgs) Handles pdPrint.PrintPage
 
-        '' フォント指定 '//Step3
+        '' フォント指定
         '1段目
         Dim hFont As New System.Drawing.Font("ＭＳ ゴシック", 10, FontStyle.Regular, GraphicsUnit.Point)
         'バーコード印字指定
