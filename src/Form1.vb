@@ -214,21 +214,21 @@ Public Class Form1
         '戻り値初期化
         retVal = -1
         Try
-            Dim tmpdata1 As UInteger
-            Dim tmpdata2 As UInteger
+            Dim printMode As UInteger
+            Dim paperSource As UInteger
 
             '' prtする対象データに合わせる
             If m_Page = 0 Then
-                tmpdata1 = ESD_DC_4_BPP
-                tmpdata2 = dmData(selected1)
+                printMode = ESD_DC_4_BPP
+                paperSource = dmData(selected1)
             Else
-                tmpdata1 = ESD_DC_1_BPP
-                tmpdata2 = dmData(selected2)
+                printMode = ESD_DC_1_BPP
+                paperSource = dmData(selected2)
             End If
 
             'アドレスを取得する
-            Dim h_devMode1 As GCHandle = GCHandle.Alloc(tmpdata1, GCHandleType.Pinned)
-            Dim h_devMode2 As GCHandle = GCHandle.Alloc(tmpdata2, GCHandleType.Pinned)
+            Dim h_printMode As GCHandle = GCHandle.Alloc(printMode, GCHandleType.Pinned)
+            Dim h_paperSource As GCHandle = GCHandle.Alloc(paperSource, GCHandleType.Pinned)
 
             'ふたつのモードを設定（プリントはしない）
             Dim hdevmode As IntPtr
@@ -239,12 +239,12 @@ Public Class Form1
 
                 ' Each value is sent as a 4-byte UInteger.
                 If (m_objAPI.SetData(APD_DM_PRINTING_BPP, _
-                                     h_devMode1.AddrOfPinnedObject().ToInt32(), _
-                                     Marshal.SizeOf(tmpdata1)) = 0) Then
+                                     h_printMode.AddrOfPinnedObject().ToInt32(), _
+                                     Marshal.SizeOf(printMode)) = 0) Then
 
                     If (m_objAPI.SetData(15, _
-                                         h_devMode2.AddrOfPinnedObject().ToInt32(), _
-                                         Marshal.SizeOf(tmpdata2)) = 0) Then
+                                         h_paperSource.AddrOfPinnedObject().ToInt32(), _
+                                         Marshal.SizeOf(paperSource)) = 0) Then
 
                         '調整用情報を取得
                         Dim DevModePtr_W As IntPtr
@@ -282,8 +282,8 @@ Public Class Form1
                 End If
             End If
 
-            h_devMode1.Free()
-            h_devMode2.Free()
+            h_printMode.Free()
+            h_paperSource.Free()
             GlobalFree(hdevmode)
         Catch ex As Exception
             retVal = -1
