@@ -208,9 +208,9 @@ Public Class Form1
 
     ''' <summary>
     ''' Page 0 uses 4-bit tone with the no-feed, no-cut bin. Later pages use 1-bit tone with the
-    ''' feed-and-cut bin. The resulting DEVMODE is handed to e.PrinterSettings.
+    ''' feed-and-cut bin. The resulting DEVMODE is handed to document.PrinterSettings.
     ''' </summary>
-    Private Sub SetPrintMode(ByVal e As PrintDocument)
+    Private Sub SetPrintMode(ByVal document As PrintDocument)
         '戻り値初期化
         retVal = -1
         Try
@@ -232,7 +232,7 @@ Public Class Form1
 
             'ふたつのモードを設定（プリントはしない）
             Dim hdevmode As IntPtr
-            hdevmode = e.PrinterSettings.GetHdevmode()
+            hdevmode = document.PrinterSettings.GetHdevmode()
 
             ' 論理名にて印刷可能に設定
             If m_objAPI.OpenW(PRINTER_NAME, 1, IntPtr.Zero) = 0 Then
@@ -265,7 +265,7 @@ Public Class Form1
                             If m_objAPI.GetDevmodeW(DevModePtr_W, DataSize) = 0 Then
 
                                 '' 設定した情報をPrintDocumentに渡す
-                                e.PrinterSettings.SetHdevmode(DevModePtr_W)
+                                document.PrinterSettings.SetHdevmode(DevModePtr_W)
                                 retVal = 0
                             End If
 
