@@ -378,12 +378,9 @@ Public Class Form1
 
             m_Page += 1
         Else
-            hFont.Dispose()
-            bFont.Dispose()
-            ' Returning here ends the page without drawing anything.
+            ' The page ends without anything drawn on it.
             MessageBox.Show("プリンタを利用できません。", "Program15", _
                 MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-            Return
         End If
         hFont.Dispose()
         bFont.Dispose()
